@@ -7,11 +7,11 @@ set -e
 stubs=$(cd "$(dirname "$0")" && pwd)
 top=$(dirname "$stubs")
 gcc -shared -fPIC -o "$stubs/libmpr.so" "$stubs/mpr.c"
-dotnet build -nologo -v q "$stubs/LoginServer" >/dev/null
+dotnet build -nologo -v q -clp:ErrorsOnly "$stubs/LoginServer"
 case "$1" in
-  start) dotnet build -nologo -v q "$top/src" >/dev/null
+  start) dotnet build -nologo -v q -clp:ErrorsOnly "$top/src"
          cmd=(mono "$top/src/bin/Debug/net48/NAS.exe") ;;
-  test)  dotnet build -nologo -v q "$top/tests" >/dev/null
+  test)  dotnet build -nologo -v q -clp:ErrorsOnly "$top/tests"
          packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
          cmd=(mono "$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" "$top/tests/bin/Debug/net48/Tests.dll")
          cd "$(mktemp -d)" ;;
