@@ -1,9 +1,5 @@
 ' The jobs of NAS, driven through Form1 as a user does. Run by `stubs/with-stubs.sh test`, which joins
 ' them to the stand-ins: the login server (its output in LOGIN_SERVER_LOG), libmpr.so and NAS_ROOT.
-Imports System.ComponentModel
-Imports System.IO
-Imports NAS
-Imports Xunit
 
 Public Class Form1Tests
     Implements IDisposable

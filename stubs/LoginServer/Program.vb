@@ -1,8 +1,6 @@
 ' Stand-in for the company's login web application (http://p7.dorlalio.example/bradavia/login/...).
 ' Usage: LoginServer.exe PORT USERS_FILE. NAS reaches it through http_proxy=http://127.0.0.1:PORT.
 ' Users come from USERS_FILE (login name, password, group per line); changed passwords stay in memory.
-Imports System.Net
-Imports System.Text
 
 Module Program
     ReadOnly Passwords As New Dictionary(Of String, String)
