@@ -9,7 +9,7 @@ Module Program
     Sub Main(args As String())
         For Each line As String In IO.File.ReadAllLines(args(1))
             Dim fields As String() = line.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
-            If fields.Length = 3 AndAlso Not line.StartsWith("#") Then
+            If fields.Length = 3 Then
                 Passwords(fields(0)) = fields(1)
                 Groups(fields(0)) = fields(2)
             End If
@@ -20,11 +20,7 @@ Module Program
         Console.WriteLine("LoginServer listening on port " & args(0))
         Do
             Dim context As HttpListenerContext = listener.GetContext()
-            Try
-                Answer(context)
-            Catch ex As Exception
-                Console.WriteLine("error: " & ex.Message)
-            End Try
+            Answer(context)
             context.Response.Close()
         Loop
     End Sub
