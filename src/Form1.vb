@@ -4,6 +4,7 @@ Public Class Form1
     Const RESOURCETYPE_ANY As Long = &H0
     Const RESOURCEDISPLAYTYPE_SHARE As Long = &H3
     Const CONNECT_UPDATE_PROFILE As Long = &H1
+    Const ERROR_NOT_CONNECTED As Long = 2250
     Public Structure NETRESOURCE
         Public dwScope As Integer
         Public dwType As Integer
@@ -124,12 +125,12 @@ Public Class Form1
         DisconnectAllNAS(1)
     End Sub
     Private Sub ChangePassword(ByVal LoginID As String, ByVal Password As String)
-        Process.Start("http://p7.dorlalio.example/bradavia/login/change_password/" & LoginID & "/" & Password & "/")
+        Process.Start("http://p7.dorlalio.example/bradavia/login/change_password/" & Uri.EscapeDataString(LoginID) & "/" & Uri.EscapeDataString(Password) & "/")
         Return
     End Sub
     Private Function CheckLoginURL(ByVal loginid As String, ByVal password As String) As Integer
         Dim wCli As New System.Net.WebClient
-        Dim url As String = "http://p7.dorlalio.example/bradavia/login/login/" & loginid & "/" & password & "/" & pMacAddress & "/" & pPCName & "/" & pUserName & "/"
+        Dim url As String = "http://p7.dorlalio.example/bradavia/login/login/" & Uri.EscapeDataString(loginid) & "/" & Uri.EscapeDataString(password) & "/" & Uri.EscapeDataString(pMacAddress) & "/" & Uri.EscapeDataString(pPCName) & "/" & Uri.EscapeDataString(pUserName) & "/"
         Dim st As IO.Stream = wCli.OpenRead(url)
         Dim sr As New IO.StreamReader(st, System.Text.Encoding.GetEncoding("euc-jp"))
         Dim shtml As String = sr.ReadToEnd
@@ -137,7 +138,10 @@ Public Class Form1
         st.Close()
         Dim iStart As Integer = shtml.IndexOf("<body>")
         Dim iEnd As Integer = shtml.IndexOf("</body>")
-        Dim str As String = shtml.Substring(iStart + 6, iEnd - 6 - iStart)
+        Dim str As String = ""
+        If iStart >= 0 And iEnd > iStart Then
+            str = shtml.Substring(iStart + 6, iEnd - 6 - iStart)
+        End If
         Dim result As String
         If str.Contains("<") Then
             result = ""
@@ -183,7 +187,7 @@ Public Class Form1
             nr.dwUsage = RESOURCETYPE_ANY
             nr.Comment = Nothing
             nr.Provider = Nothing
-            ResultNAS = WNetAddConnection2(nr, OrgPassword, OrgUsername, 0) '0:既に同じものが登録済みもしくは接続済みの場合はエラー１１２排出
+            ResultNAS = WNetAddConnection2(nr, strPassword, strUserName, 0) '0:既に同じものが登録済みもしくは接続済みの場合はエラー１１２排出
 
             If ResultNAS <> 0 Then '0:既に同じものが登録済みもしくは接続済みの場合はエラー１１２排出
                 '接続失敗時に代わりの処理
@@ -214,8 +218,7 @@ Public Class Form1
                 Return ResultNAS
             End If
         Catch ep As ApplicationException
-            StopProcess(0) ' 強制終了
-            Throw
+            Return ResultNAS
         Catch ex As Exception
             Dim Msg As String = strNASFolder & "に接続できません。 エラーメッセージ: " & vbCrLf & vbCrLf
             Msg &= ex.Message
@@ -246,7 +249,7 @@ Public Class Form1
     End Sub
     Private Function CheckLogoutURL(ByVal loginid As String, ByVal password As String) As Integer
         Dim wCli As New System.Net.WebClient
-        Dim url As String = "http://p7.dorlalio.example/bradavia/login/logout/" & loginid & "/" & password & "/"
+        Dim url As String = "http://p7.dorlalio.example/bradavia/login/logout/" & Uri.EscapeDataString(loginid) & "/" & Uri.EscapeDataString(password) & "/"
         Dim st As IO.Stream = wCli.OpenRead(url)
         Dim sr As New IO.StreamReader(st, System.Text.Encoding.GetEncoding("euc-jp"))
         Dim shtml As String = sr.ReadToEnd
@@ -282,7 +285,7 @@ Public Class Form1
         Try
             Dim rc As Integer = 0
             rc = WNetCancelConnection2(driveletter, RESOURCE_CONNECTED, -1)
-            If rc <> 0 Then
+            If rc <> 0 And rc <> ERROR_NOT_CONNECTED Then ' ERROR_NOT_CONNECTED:ネットワークドライブでない（ローカル・リムーバブル）ドライブ
                 Dim Message As String = (New Win32Exception(rc)).Message
                 Dim Msg As String = driveletter & " を切断できません。 エラーメッセージ: " & vbCrLf & vbCrLf
                 Msg &= "(Error " & rc & ") " & Message
@@ -308,7 +311,7 @@ Public Class Form1
         ' Start the timer.
         ' 起動時間の処理
         pStartTime = DateTime.Now
-        Label4.Text = Now.ToString("hh:mm:ss")
+        Label4.Text = Now.ToString("HH:mm:ss")
         Dim pLimitTime As DateTime = New DateTime(Integer.Parse(pStartTime.Year), Integer.Parse(pStartTime.Month), Integer.Parse(pStartTime.Day), 23, 55, 0) ' 23:55
         pTimeSpan = pLimitTime - pStartTime
         Timer1.Interval = 1000
@@ -316,7 +319,7 @@ Public Class Form1
     End Sub
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Timer1.Tick
         ' This timer happens once a second.
-        Dim strNow As Date = CDate(Now.ToString("hh:mm:ss"))
+        Dim strNow As Date = CDate(Now.ToString("HH:mm:ss"))
         Label4.Text = strNow
 
         If TimeSpan.Compare(DateTime.Now.TimeOfDay, New TimeSpan(23, 50, 0)) = -1 Then
@@ -342,8 +345,8 @@ Public Class Form1
     End Sub
     Private Sub StopProcess(ByVal mode As Integer)
         If mode > 0 Then
-            ' ネットワークドライブを全切断
-            DisconnectAllNAS(1)
+            ' ネットワークドライブを全切断（ログアウトはMe.CloseのFormClosingで行う）
+            DisconnectAllNAS(0)
         End If
         Me.Close()              ' ログインプロセスの終了
         Application.Exit()

@@ -56,12 +56,13 @@ Public Class Form1Tests
     <Fact>
     Public Sub StartShowsThePcAndUnmapsDrivesLeftFromBefore()
         Dim before As New Form1.NETRESOURCE With {.LocalName = "T:", .RemoteName = "\\nas\社内共有"}
-        Assert.Equal(0, Form1.WNetAddConnection2(before, "", "", 0))
+        Assert.Equal(0, Form1.WNetAddConnection2(before, "", "user1", 0))
+        Directory.CreateDirectory("Z:") ' a local disk, which stays
         Dim form As Form1 = Open()
         Assert.Contains("MACアドレス：", form.status.Text)
         Assert.Contains("PC名：" & Net.Dns.GetHostName(), form.status.Text)
         Assert.Contains("PCユーザー名：" & Environment.UserName, form.status.Text)
-        Assert.Equal("", Drives())
+        Assert.Equal("Z", Drives())
         Assert.True(form.Button1.Visible)
         Assert.False(form.Button3.Visible)
         form.Close()
@@ -70,6 +71,7 @@ Public Class Form1Tests
     <Theory>
     <InlineData("tenken", "pass2", "TUXY")>
     <InlineData("system", "pass6", "STUVWXY")>
+    <InlineData("kigou", "p/ss#1", "TXY")>
     Public Sub LoginMapsTheGroupsDrives(loginName As String, password As String, expected As String)
         Dim form As Form1 = LogIn(loginName, password)
         Assert.Equal(expected, Drives())
@@ -78,6 +80,7 @@ Public Class Form1Tests
         Assert.False(form.Button1.Visible)
         Assert.True(form.Button3.Visible)
         form.Close()
+        Assert.Empty(Closed) ' no login error on the logout
     End Sub
 
     <Theory>
@@ -136,20 +139,45 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub MissingShareStopsWithAnError()
+    Public Sub AnswerWithoutBodyIsALoginErrorAndEnds()
+        Dim proxy As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0) ' answers each request with a page without <body>
+        proxy.Start()
+        Dim answer As New Threading.Thread(Sub()
+                                              Do
+                                                  Using client As Net.Sockets.TcpClient = proxy.AcceptTcpClient(), stream As Net.Sockets.NetworkStream = client.GetStream()
+                                                      stream.Read(New Byte(4095) {}, 0, 4096)
+                                                      Dim page As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.0 200 OK" & vbCrLf & vbCrLf & "<html>Service Unavailable</html>")
+                                                      stream.Write(page, 0, page.Length)
+                                                  End Using
+                                              Loop
+                                          End Sub) With {.IsBackground = True}
+        answer.Start()
+        Dim saved As Net.IWebProxy = Net.WebRequest.DefaultWebProxy
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & CType(proxy.LocalEndpoint, Net.IPEndPoint).Port)
+        Try
+            Dim form As Form1 = LogIn("tenken", "pass2")
+            Assert.Contains("ログインエラー", form.status.Text)
+            Assert.Contains("ログイン", Closed)
+            Assert.True(form.IsDisposed)
+        Finally
+            Net.WebRequest.DefaultWebProxy = saved
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MissingShareIsAConnectionErrorAndTheRestIsMapped()
         Dim nas As String = Directory.CreateDirectory("nas").FullName
         Directory.CreateDirectory(Path.Combine(nas, "社内共有"))
+        File.WriteAllText(Path.Combine(nas, "社内共有", ".users"), "user1")
         Dim saved As String = Environment.GetEnvironmentVariable("NAS_ROOT")
         Environment.SetEnvironmentVariable("NAS_ROOT", nas)
         Try
-            Dim form As Form1 = Open()
-            form.TextBox1.Text = "ippan"
-            form.TextBox2.Text = "pass1"
-            Assert.Throws(Of ApplicationException)(Sub() form.Button1.PerformClick())
+            Dim form As Form1 = LogIn("ippan", "pass1")
             Assert.Contains("接続処理:パスが見つかりません。", form.status.Text)
-            Assert.Contains("ドライブ選択", Closed)
-            Assert.Equal("", Drives())
-            Assert.True(form.IsDisposed)
+            Assert.Equal({"ドライブ選択", "接続", "ドライブ選択", "接続"}, Closed)
+            Assert.Equal("T", Drives())
+            Assert.True(form.Button3.Visible)
+            form.Close()
         Finally
             Environment.SetEnvironmentVariable("NAS_ROOT", saved)
         End Try
