@@ -192,9 +192,6 @@ Public Class Form1
             If ResultNAS <> 0 Then '0:既に同じものが登録済みもしくは接続済みの場合はエラー１１２排出
                 '接続失敗時に代わりの処理
                 Select Case ResultNAS
-                    Case 0
-                        status.Text = status.Text.ToString & vbNewLine & "接続処理:正常終了。"
-                        Debug.Print("接続処理:正常終了。:" & ResultNAS)
                     Case 53
                         status.Text = status.Text.ToString & vbNewLine & "接続処理:PCが見つかりません。:" & ResultNAS
                         Debug.Print("接続処理:PCが見つかりません。:" & ResultNAS)
