@@ -181,7 +181,7 @@ Public Class Form1
         Try
             nr.dwScope = 2
             nr.dwType = 1
-            nr.dwDisplayType = 3
+            nr.dwDisplayType = RESOURCEDISPLAYTYPE_SHARE
             nr.LocalName = strDrive
             nr.RemoteName = strNASFolder
             nr.dwUsage = RESOURCETYPE_ANY
@@ -281,7 +281,7 @@ Public Class Form1
         Dim strException As String
         Try
             Dim rc As Integer = 0
-            rc = WNetCancelConnection2(driveletter, RESOURCE_CONNECTED, -1)
+            rc = WNetCancelConnection2(driveletter, CONNECT_UPDATE_PROFILE, -1)
             If rc <> 0 And rc <> ERROR_NOT_CONNECTED Then ' ERROR_NOT_CONNECTED:ネットワークドライブでない（ローカル・リムーバブル）ドライブ
                 Dim Message As String = (New Win32Exception(rc)).Message
                 Dim Msg As String = driveletter & " を切断できません。 エラーメッセージ: " & vbCrLf & vbCrLf
@@ -309,7 +309,7 @@ Public Class Form1
         ' 起動時間の処理
         pStartTime = DateTime.Now
         Label4.Text = Now.ToString("HH:mm:ss")
-        Dim pLimitTime As DateTime = New DateTime(Integer.Parse(pStartTime.Year), Integer.Parse(pStartTime.Month), Integer.Parse(pStartTime.Day), 23, 55, 0) ' 23:55
+        Dim pLimitTime As DateTime = New DateTime(pStartTime.Year, pStartTime.Month, pStartTime.Day, 23, 55, 0) ' 23:55
         pTimeSpan = pLimitTime - pStartTime
         Timer1.Interval = 1000
         Timer1.Enabled = True
