@@ -158,7 +158,6 @@ Public Class Form1
     Private Function ConnectNAS(ByVal strUserName As String, ByVal strPassword As String, ByVal Folder As String, ByVal Drive As String) As Integer
         ' ログオン認証行う
         ' ログイン認証
-        Dim result As Integer = Nothing
         ' 未入力チェック
         If strUserName = "" Or strPassword = "" Then
             MsgBox("ログイン名／パスワードが空白です", MsgBoxStyle.Exclamation, "ログイン")
@@ -172,10 +171,6 @@ Public Class Form1
         '　WNetAddConnection2 パラメータ詳細はこちらが詳しいです・・・
         '　http://codezine.jp/article/detail/2601
         '****************************************************************************
-        Dim strException As String
-        Dim blnException As Boolean = False
-        Dim blnException_Win32 As Boolean = False
-        Dim blnException_Ap As Boolean = False
         Dim ResultNAS As Integer
         Dim nr As NETRESOURCE
         Try
@@ -278,7 +273,6 @@ Public Class Form1
     Private Function DisconnectNAS(ByVal drive As String) As Integer
         ' ドライブの接続を切断する（コマンド処理）
         Dim driveletter As String = drive
-        Dim strException As String
         Try
             Dim rc As Integer = 0
             rc = WNetCancelConnection2(driveletter, CONNECT_UPDATE_PROFILE, -1)
