@@ -67,51 +67,51 @@ Public Class Form1
             StopProcess(0) ' 強制終了
             Return
         End If
-        Dim pUserName As String = "user" & intResult
-        Dim pPassword As String = "<NAS_USER_PASSWORD>"
+        Dim strNASUserName As String = "user" & intResult
+        Dim strNASPassword As String = "<NAS_USER_PASSWORD>"
         If intResult = 6 Then
             ' システム
-            Dim Result As Integer = ConnectNAS(pUserName, pPassword, "システム", "S:")
+            Dim Result As Integer = ConnectNAS(strNASUserName, strNASPassword, "システム", "S:")
             If Result <> 0 Then
                 MsgBox("接続エラー：システム(S:)", MsgBoxStyle.Exclamation, "接続")
             End If
         End If
         If intResult > 0 Then
             ' 社内共有
-            Dim Result As Integer = ConnectNAS(pUserName, pPassword, "社内共有", "T:")
+            Dim Result As Integer = ConnectNAS(strNASUserName, strNASPassword, "社内共有", "T:")
             If Result <> 0 Then
                 MsgBox("接続エラー：社内共有(T:)", MsgBoxStyle.Exclamation, "接続")
             End If
         End If
         If intResult = 2 Or intResult = 5 Or intResult = 6 Then
             ' 点検
-            Dim Result As Integer = ConnectNAS(pUserName, pPassword, "点検", "U:")
+            Dim Result As Integer = ConnectNAS(strNASUserName, strNASPassword, "点検", "U:")
             If Result <> 0 Then
                 MsgBox("接続エラー：点検(U:)", MsgBoxStyle.Exclamation, "接続")
             End If
         End If
         If intResult = 3 Or intResult = 5 Or intResult = 6 Then
             ' 工事
-            Dim Result As Integer = ConnectNAS(pUserName, pPassword, "工事", "V:")
+            Dim Result As Integer = ConnectNAS(strNASUserName, strNASPassword, "工事", "V:")
             If Result <> 0 Then
                 MsgBox("接続エラー：工事(V:)", MsgBoxStyle.Exclamation, "接続")
             End If
         End If
         If intResult = 4 Or intResult = 5 Or intResult = 6 Then
             ' 総務
-            Dim Result As Integer = ConnectNAS(pUserName, pPassword, "総務", "W:")
+            Dim Result As Integer = ConnectNAS(strNASUserName, strNASPassword, "総務", "W:")
             If Result <> 0 Then
                 MsgBox("接続エラー：総務(W:)", MsgBoxStyle.Exclamation, "接続")
             End If
         End If
         If intResult > 0 Then
             ' 写真
-            Dim Result_1 As Integer = ConnectNAS(pUserName, pPassword, "写真", "X:")
-            If Result_1 <> 0 Then
+            Dim ResultPhoto As Integer = ConnectNAS(strNASUserName, strNASPassword, "写真", "X:")
+            If ResultPhoto <> 0 Then
                 MsgBox("接続エラー：写真(X:)", MsgBoxStyle.Exclamation, "接続")
             End If
-            Dim Result_2 As Integer = ConnectNAS(pUserName, pPassword, "不良一覧", "Y:")
-            If Result_2 <> 0 Then
+            Dim ResultDefectList As Integer = ConnectNAS(strNASUserName, strNASPassword, "不良一覧", "Y:")
+            If ResultDefectList <> 0 Then
                 MsgBox("接続エラー：不良一覧(Y:)", MsgBoxStyle.Exclamation, "接続")
             End If
         End If
@@ -310,12 +310,12 @@ Public Class Form1
     End Sub
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Timer1.Tick
         ' This timer happens once a second.
-        Dim strNow As Date = CDate(Now.ToString("HH:mm:ss"))
-        Label4.Text = strNow
+        Dim dtNow As Date = CDate(Now.ToString("HH:mm:ss"))
+        Label4.Text = dtNow
 
         If TimeSpan.Compare(DateTime.Now.TimeOfDay, New TimeSpan(23, 50, 0)) = -1 Then
             ' Process the current time...
-            Label4.Text = strNow
+            Label4.Text = dtNow
         Else
             ' No items to process.
             Label4.Text = "過ぎました"
@@ -323,14 +323,14 @@ Public Class Form1
         End If
         ' 現在日付を取得
         Dim datetimenow As DateTime = DateTime.Now
-        Dim intTimeSpanNow As TimeSpan = datetimenow - pStartTime
-        Label4.Text = intTimeSpanNow.ToString("hh\:mm\:ss")
-        If TimeSpan.Compare(intTimeSpanNow, pTimeSpan) = 1 Then
+        Dim tsElapsed As TimeSpan = datetimenow - pStartTime
+        Label4.Text = tsElapsed.ToString("hh\:mm\:ss")
+        If TimeSpan.Compare(tsElapsed, pTimeSpan) = 1 Then
             ' 強制終了
-            Label4.Text = "過ぎました" & intTimeSpanNow.ToString("hh\:mm\:ss")
+            Label4.Text = "過ぎました" & tsElapsed.ToString("hh\:mm\:ss")
             StopProcess(1) ' 強制終了
         Else
-            Label4.Text = intTimeSpanNow.ToString("hh\:mm\:ss")
+            Label4.Text = tsElapsed.ToString("hh\:mm\:ss")
         End If
         Return
     End Sub
