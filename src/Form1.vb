@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Public Class Form1
-    Const RESOURCE_CONNECTED As Long = &H1
     Const RESOURCETYPE_ANY As Long = &H0
     Const RESOURCEDISPLAYTYPE_SHARE As Long = &H3
     Const CONNECT_UPDATE_PROFILE As Long = &H1
